@@ -7,7 +7,7 @@ Partial Public Class frmOptions
     ''' The unit flags live in the "Start" subkey and the viewer settings in the "WPFViewer" subkey,
     ''' both under the current user's hive. SetValue creates a missing subkey on first save.
     ''' </summary>
-    Private Const RegPath As String = "HKEY_CURRENT_USER\Software\Alrevo\Alrevo50\"
+    Private Const RegPath As String = frmMain.RegPath
 
     Private Sub frmOptions_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         Dim Result As String
@@ -53,7 +53,7 @@ Partial Public Class frmOptions
         Try
             Me.cmbSortOrder.SelectedIndex = CInt(Registry.GetValue(RegPath & "WPFViewer", "SortOrder", "0"))
         Catch ex As Exception
-            Me.cmbViewMode.SelectedIndex = 0
+            Me.cmbSortOrder.SelectedIndex = 0
         End Try
 
         'Scroll-Wheel-Action

@@ -52,7 +52,7 @@ Partial Public Class frmMain
     Private ZoomProfile As Double = 1
     Private TopInfoText As String
     Private SelectedDiveProfile2 As Profile.ProfileTypes = Profile.ProfileTypes.Depth
-    Private Const RegPath As String = "HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\"
+    Friend Const RegPath As String = "HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\"
     Private WindowTitle As String = "Diving Log Viewer"
 
     Private sbShowPhoto As Storyboard
