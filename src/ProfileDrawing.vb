@@ -60,11 +60,7 @@ Partial Public Class Profile
             If i = 1 Or Value > m_MaxValue Then m_MaxValue = Value
             ' The depth scale starts at the surface, 0.
             If m_ProfileType <> ProfileTypes.Depth And (i = 1 Or Value < m_MinValue) Then m_MinValue = Value
-            If m_ProfileType = ProfileTypes.Depth Then
-                m_ProfilePoints.Add(New Point(i * m_ProfileInterval / 60, Value))
-            Else
-                m_ProfilePoints.Add(New Point(i * m_ProfileInterval / 60, -Value))
-            End If
+            m_ProfilePoints.Add(New Point(i * m_ProfileInterval / 60, If(m_ProfileType = ProfileTypes.Depth, Value, -Value)))
         Next
         If m_ProfileType = ProfileTypes.Depth Then m_ProfilePoints.Add(New Point(m_TimeValue, 0))
     End Sub

@@ -270,9 +270,10 @@ Namespace Global.Infragistics.Windows.DataPresenter
         Private Sub MoveActiveRecord(ByVal offset As Integer)
             Dim index As Integer = Items.IndexOf(CurrentItem) + offset
             If index < 0 OrElse index >= Items.Count Then Exit Sub
+            Dim record As Record = Records(index)
             Dim wasSelected As Boolean = MyBase.SelectedItems.Count > 0
-            ActiveRecord = Records(index)
-            If wasSelected Then ActiveRecord.IsSelected = True
+            ActiveRecord = record
+            If wasSelected Then record.IsSelected = True
         End Sub
 
         Protected Overrides Sub OnSelectionChanged(ByVal e As SelectionChangedEventArgs)
@@ -292,7 +293,7 @@ Namespace Global.Infragistics.Windows.DataPresenter
             Dim groupBy As Boolean = IsGroupByAreaExpanded OrElse (existing IsNot Nothing AndAlso existing.IsGroupBy)
             Dim direction As ListSortDirection = ListSortDirection.Ascending
             If existing IsNot Nothing AndAlso existing.Direction = ListSortDirection.Ascending Then direction = ListSortDirection.Descending
-            For Each f As FieldSortDescription In sorted.Where(Function(s) s.FieldName = name OrElse Not (groupBy OrElse s.IsGroupBy)).ToList()
+            For Each f As FieldSortDescription In sorted.Where(Function(s) s.FieldName = name OrElse (Not groupBy AndAlso Not s.IsGroupBy)).ToList()
                 sorted.Remove(f)
             Next
             sorted.Add(New FieldSortDescription With {.FieldName = name, .Direction = direction, .IsGroupBy = groupBy})
