@@ -896,8 +896,8 @@ Module modDir
   End Function
 
   ''' <summary>
-  ''' Decides from Platform and the version numbers. NT major 6 is always reported as Vista, and
-  ''' higher majors give "Unknown".
+  ''' Decides from Platform and the version numbers. NT 6.0 is reported as Vista, and later NT 6
+  ''' minors and higher majors give "Unknown".
   ''' </summary>
   Public Function GetWindowsVersion() As String
     'Name des Betriebssystems zurückgeben
@@ -911,8 +911,8 @@ Module modDir
             Case 0
               Return "Windows 95"
             Case 10
-              ' The Revision number never formats with letters, so this string never matches.
-              If .Version.Revision.ToString = "2222A" Then
+              ' The second edition is build 2222.
+              If .Version.Build = 2222 Then
                 Return "Windows 98 Second Edition"
               Else
                 Return "Windows 98"
@@ -942,7 +942,8 @@ Module modDir
                   Return "Unknown"
               End Select
             Case 6
-              Return "Windows Vista"
+              ' Later systems can report 6.2 to a program without a manifest, so only 6.0 is named.
+              If .Version.Minor = 0 Then Return "Windows Vista" Else Return "Unknown"
             Case Else
               Return "Unknown"
 
@@ -975,9 +976,9 @@ Module modDir
           ' Example: 1536 bytes / 1024 = 1.5, shown as "1.50 KB". The decimal separator follows
           ' the current culture.
           Return Format(s / 1024, "###0.00") & " " & "KB"
-        Case 1048576 To 1043741824
+        Case 1048576 To 1073741823
           Return Format(s / 1048576.0, "###0.00") & " " & "MB"
-        Case Is > 1043741824
+        Case Is > 1073741823
           Return Format(s / 1073741824.0, "###0.00") & " " & "GB"
         Case Else
           Return "0 bytes"

@@ -229,7 +229,7 @@ Public Class DBConn
 			Me.m_ConnOle.Close()
 		ElseIf (Me.m_DBType = DBTypes.MySqlDB) Then
 			Me.m_ConnMySql.Close()
-		ElseIf (Me.m_DBType = DBTypes.SqlServerFile) Then
+		ElseIf (Me.m_DBType = DBTypes.SqlServerFile Or Me.m_DBType = DBTypes.SqlServerDB) Then
 			Me.m_ConnSql.Close()
 		End If
 		Me.m_DBDataSet = Nothing
@@ -356,7 +356,7 @@ Public Class DBConn
 					intRet = -1
 				End Try
 			End If
-		ElseIf (Me.m_DBType = DBTypes.SqlServerFile) Then
+		ElseIf (Me.m_DBType = DBTypes.SqlServerFile Or Me.m_DBType = DBTypes.SqlServerDB) Then
 			If Me.m_ConnSql.State = ConnectionState.Open Then
 				Me.m_CommandSql = New System.Data.SqlClient.SqlCommand(SQLstr, Me.m_ConnSql)
 				Try

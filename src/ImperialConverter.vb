@@ -15,7 +15,7 @@ Public Class ImperialConverter
         Dim vntArr() As Object
         Dim dblValues As Double
 
-        If IsNumeric(value) Or value.ToString.Contains("|") Then
+        If IsNumeric(value) Or (Not IsNothing(value) AndAlso value.ToString.Contains("|")) Then
             If IsNothing(parameter) Then
                 ' A missing parameter becomes 99, which the case below turns into DBNull.
                 parameter = 99

@@ -117,9 +117,10 @@ Partial Public Class Profile
     End Property
 
     ''' <summary>
-    ''' Builds a connected line chart of the builder's depth samples, starting at the origin.
+    ''' Builds a connected line chart of the builder's depth samples, starting at the origin, and
+    ''' returns the rectangle that it fills.
     ''' </summary>
-    Public Sub DrawProfile2()
+    Public Function DrawProfile2() As System.Windows.Shapes.Rectangle
 
         Dim dg As New GeometryDrawing
         Dim line As System.Windows.Media.LineGeometry
@@ -166,10 +167,11 @@ Partial Public Class Profile
         rect.Stroke = System.Windows.Media.Brushes.Black
         rect.StrokeThickness = 1
         rect.Fill = db
+        Return rect
 
-    End Sub
+    End Function
 
-    Public Sub DrawProfile3()
+    Public Function DrawProfile3() As System.Windows.Shapes.Path
         ' create a PathFigure  
         Dim pathF As New System.Windows.Media.PathFigure
 
@@ -209,8 +211,9 @@ Partial Public Class Profile
         path.Stroke = System.Windows.Media.Brushes.Black
         path.StrokeThickness = 1
         path.Data = pg
+        Return path
 
-    End Sub
+    End Function
     ''' <summary>
     ''' Leaves every field at its default: no points, zero interval, and Depth as the type.
     ''' </summary>

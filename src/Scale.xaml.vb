@@ -192,7 +192,8 @@ Public Class Scale
                 grdScale.Rows = CInt(myFloatTicks)
 
 
-                For iFloat = myFloatStart To myFloatEnd Step TickStep
+                ' Half a step past the end keeps the last label when the summed steps overshoot it.
+                For iFloat = myFloatStart To myFloatEnd + TickStep / 2 Step TickStep
                     Dim myLabel As New Label
                     myLabel.Content = m_ValuePrefix & iFloat.ToString(sFormat) & m_ValueSuffix
                     myLabel.VerticalAlignment = Windows.VerticalAlignment.Top
@@ -205,10 +206,11 @@ Public Class Scale
                         myLabel.Padding = New Thickness(5, 0, 0, 0)
                     End If
                     ' Only in count mode are the last two labels lifted by 7.5 and 15.
-                    If iFloat = myFloatEnd - TickStep And UseTickCount = True Then
+                    ' The summed steps drift, so a label within half a step of a value counts as it.
+                    If Math.Abs(iFloat - (myFloatEnd - TickStep)) < TickStep / 2 And UseTickCount = True Then
                         myLabel.Margin = New Thickness(0, -7.5, 0, 0)
                     End If
-                    If iFloat = myFloatEnd And UseTickCount = True Then
+                    If Math.Abs(iFloat - myFloatEnd) < TickStep / 2 And UseTickCount = True Then
                         myLabel.Margin = New Thickness(0, -15, 0, 0)
                     End If
                     grdScale.Children.Add(myLabel)
@@ -222,7 +224,7 @@ Public Class Scale
                 grdScale.Margin = New Thickness(bottomMargin, 0, topMargin, 0)
                 grdScale.Columns = CInt(myFloatTicks)
                 grdScale.Rows = 1
-                For iFloat = myFloatStart To myFloatEnd Step TickStep
+                For iFloat = myFloatStart To myFloatEnd + TickStep / 2 Step TickStep
                     Dim myLabel As New Label
                     myLabel.Content = m_ValuePrefix & iFloat.ToString(sFormat) & m_ValueSuffix
                     myLabel.HorizontalAlignment = Windows.HorizontalAlignment.Left

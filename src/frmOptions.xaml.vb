@@ -13,29 +13,30 @@ Partial Public Class frmOptions
         Dim Result As String
 
         'Units aus Registry holen: US-Units
-        Result = Registry.GetValue(RegPath & "Start", "UnitFeet", "").ToString
+        ' GetValue gives Nothing while the subkey is missing, and Nothing is not "1".
+        Result = CStr(Registry.GetValue(RegPath & "Start", "UnitFeet", ""))
         ' Only "1" selects the US unit. Any other value leaves the metric button that the XAML
         ' checks by default.
         If Result = "1" Then
             optDepth2.IsChecked = True
         End If
 
-        Result = Registry.GetValue(RegPath & "Start", "UnitPsi", "").ToString
+        Result = CStr(Registry.GetValue(RegPath & "Start", "UnitPsi", ""))
         If Result = "1" Then
             optPress2.IsChecked = True
         End If
 
-        Result = Registry.GetValue(RegPath & "Start", "UnitLbs", "").ToString
+        Result = CStr(Registry.GetValue(RegPath & "Start", "UnitLbs", ""))
         If Result = "1" Then
             optWeight2.IsChecked = True
         End If
 
-        Result = Registry.GetValue(RegPath & "Start", "UnitFahrenh", "").ToString
+        Result = CStr(Registry.GetValue(RegPath & "Start", "UnitFahrenh", ""))
         If Result = "1" Then
             optTemp2.IsChecked = True
         End If
 
-        Result = Registry.GetValue(RegPath & "Start", "UnitCuft", "").ToString
+        Result = CStr(Registry.GetValue(RegPath & "Start", "UnitCuft", ""))
         If Result = "1" Then
             optVol2.IsChecked = True
         End If

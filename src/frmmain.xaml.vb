@@ -180,6 +180,8 @@ Partial Public Class frmMain
     End Sub
 
     Protected Overrides Sub OnSourceInitialized(ByVal e As System.EventArgs)
+        ' The base raises SourceInitialized, whose handler extends the glass frame.
+        MyBase.OnSourceInitialized(e)
         Try
             ' Registry.GetValue returns Nothing when the key does not exist, so ToString throws
             ' and the Catch keeps the XAML size and position. Only "Maximized" and "Normal" are
@@ -460,7 +462,7 @@ Partial Public Class frmMain
     Public Sub LoadUnits()
 
         Try
-            If Registry.GetValue("HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\Start", "UnitFeet", "").ToString = "1" Then
+            If CStr(Registry.GetValue("HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\Start", "UnitFeet", "")) = "1" Then
                 clsImpConv.UnitFeet = True
                 XamDataGrid1.FieldLayouts(0).Fields("Depth").ConverterParameter = ImperialConvert.impConvert.MeterToFeet
             Else
@@ -472,7 +474,7 @@ Partial Public Class frmMain
         End Try
 
         Try
-            If Registry.GetValue("HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\Start", "UnitCuft", "").ToString = "1" Then
+            If CStr(Registry.GetValue("HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\Start", "UnitCuft", "")) = "1" Then
                 clsImpConv.UnitCuft = True
                 XamDataGrid1.FieldLayouts(0).Fields("ImpTank").ConverterParameter = ImperialConvert.impConvert.LiterToCuft
             Else
@@ -484,7 +486,7 @@ Partial Public Class frmMain
         End Try
 
         Try
-            If Registry.GetValue("HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\Start", "UnitPsi", "").ToString = "1" Then
+            If CStr(Registry.GetValue("HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\Start", "UnitPsi", "")) = "1" Then
                 clsImpConv.UnitPsi = True
                 XamDataGrid1.FieldLayouts(0).Fields("PresS").ConverterParameter = ImperialConvert.impConvert.BarToPsi
                 XamDataGrid1.FieldLayouts(0).Fields("PresE").ConverterParameter = ImperialConvert.impConvert.BarToPsi
@@ -498,7 +500,7 @@ Partial Public Class frmMain
         End Try
 
         Try
-            If Registry.GetValue("HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\Start", "UnitFahrenh", "").ToString = "1" Then
+            If CStr(Registry.GetValue("HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\Start", "UnitFahrenh", "")) = "1" Then
                 clsImpConv.UnitFahrenh = True
                 XamDataGrid1.FieldLayouts(0).Fields("Airtemp").ConverterParameter = ImperialConvert.impConvert.CelsiusToFahrenh
                 XamDataGrid1.FieldLayouts(0).Fields("Watertemp").ConverterParameter = ImperialConvert.impConvert.CelsiusToFahrenh
@@ -512,7 +514,7 @@ Partial Public Class frmMain
         End Try
 
         Try
-            If Registry.GetValue("HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\Start", "UnitLbs", "").ToString = "1" Then
+            If CStr(Registry.GetValue("HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\Start", "UnitLbs", "")) = "1" Then
                 clsImpConv.UnitLbs = True
                 XamDataGrid1.FieldLayouts(0).Fields("Weight").ConverterParameter = ImperialConvert.impConvert.KgToLbs
             Else
@@ -1509,11 +1511,12 @@ Partial Public Class frmMain
             Dim dp As DivePictures = PhotosListBox.SelectedItem
             imgPhoto.Source = BitmapFrame.Create(New Uri(dp.Path))
             If dp.Description <> "" Then txtTopInfo.Text = dp.Description
-            ' The show storyboard runs only from the thumbnails. When stepping between photos only
-            ' the image changes.
+            ' The show storyboard runs only from the thumbnails, where the slider holds the
+            ' thumbnail zoom that is kept for the way back. When stepping between photos only the
+            ' image changes.
+            If CurrentDisplay = DisplayMode.PhotoThumbs Then ZoomPhotoThumbs = ZoomSlider.Value
             If CurrentDisplay = DisplayMode.PhotoThumbs Then sbShowPhoto.Begin(Me)
             CurrentDisplay = DisplayMode.PhotoPic
-            ZoomPhotoThumbs = ZoomSlider.Value
             Me.SetMediaTooltips()
             DisplayStatus1("Photo " & (PhotosListBox.SelectedIndex + 1).ToString & " / " & PhotosListBox.Items.Count.ToString)
             Me.SetZoomSettings()
