@@ -1514,8 +1514,10 @@ Partial Public Class frmMain
             ' The show storyboard runs only from the thumbnails, where the slider holds the
             ' thumbnail zoom that is kept for the way back. When stepping between photos only the
             ' image changes.
-            If CurrentDisplay = DisplayMode.PhotoThumbs Then ZoomPhotoThumbs = ZoomSlider.Value
-            If CurrentDisplay = DisplayMode.PhotoThumbs Then sbShowPhoto.Begin(Me)
+            If CurrentDisplay = DisplayMode.PhotoThumbs Then
+                ZoomPhotoThumbs = ZoomSlider.Value
+                sbShowPhoto.Begin(Me)
+            End If
             CurrentDisplay = DisplayMode.PhotoPic
             Me.SetMediaTooltips()
             DisplayStatus1("Photo " & (PhotosListBox.SelectedIndex + 1).ToString & " / " & PhotosListBox.Items.Count.ToString)
