@@ -361,11 +361,11 @@ Partial Public Class frmMain
         Dim dgField As Field = XamDataGrid1.FieldLayouts(0).Fields("Divedate")
         ' Any value other than 1–3 keeps the date grouping set in XAML.
         If SetValue = "1" Then
-            dgField.Settings.GroupByMode = CType(10, FieldGroupByMode)
+            dgField.Settings.GroupByMode = FieldGroupByMode.Quarter
         ElseIf SetValue = "2" Then
-            dgField.Settings.GroupByMode = CType(14, FieldGroupByMode)
+            dgField.Settings.GroupByMode = FieldGroupByMode.Year
         ElseIf SetValue = "3" Then
-            dgField.Settings.GroupByMode = CType(8, FieldGroupByMode)
+            dgField.Settings.GroupByMode = FieldGroupByMode.Month
         End If
 
 
