@@ -254,8 +254,8 @@ Partial Public Class frmMain
                 Else
                     ' A fixed RGB colour is used for the status text while the window is not
                     ' maximized on glass.
-                    lblStatus1.Foreground = New SolidColorBrush(Color.FromRgb(CType(0, Byte), CType(41, Byte), CType(99, Byte)))
-                    lblStatus2.Foreground = New SolidColorBrush(Color.FromRgb(CType(0, Byte), CType(41, Byte), CType(99, Byte)))
+                    lblStatus1.Foreground = New SolidColorBrush(Color.FromRgb(0, 41, 99))
+                    lblStatus2.Foreground = New SolidColorBrush(Color.FromRgb(0, 41, 99))
                 End If
             End If
         End If
