@@ -735,10 +735,10 @@ Partial Public Class frmMain
                         btnProfile2.Visibility = Windows.Visibility.Visible
                         brdProfile2Popup.Visibility = Windows.Visibility.Visible
                         txtNoProfile.Visibility = Windows.Visibility.Hidden
-                        Dim [rem] As Integer
+                        Dim ProfileIndex As Integer
                         ' Remembers the chosen secondary series by index, because the list is
                         ' rebuilt below. It falls back to the first entry.
-                        If ProfileListBox.SelectedIndex > -1 Then [rem] = ProfileListBox.SelectedIndex Else [rem] = 0
+                        If ProfileListBox.SelectedIndex > -1 Then ProfileIndex = ProfileListBox.SelectedIndex Else ProfileIndex = 0
 
                         ProfCol.ClearProfiles()
                         ' Profile2 feeds Temperature, Tank 1 and RBT, and Profile3 feeds Tank 2,
@@ -757,7 +757,7 @@ Partial Public Class frmMain
 
                         MainProfile.Points = clsProfile.ProfilePoints
                         Me.DrawProfileScale()
-                        ProfileListBox.SelectedIndex = [rem]
+                        ProfileListBox.SelectedIndex = ProfileIndex
                         ' Called directly to redraw the secondary series. The handler does not
                         ' read its arguments.
                         ProfileListBox_MouseLeftButtonUp(Me, Nothing)
@@ -1291,15 +1291,15 @@ Partial Public Class frmMain
     ''' pass Nothing.
     ''' </summary>
     Private Sub LogbookChanged(ByVal e As IO.FileSystemEventArgs)
-        Dim [rem] As Integer = -1
-        If XamDataGrid1.ActiveRecord IsNot Nothing Then [rem] = XamDataGrid1.ActiveRecord.Index
+        Dim ActiveIndex As Integer = -1
+        If XamDataGrid1.ActiveRecord IsNot Nothing Then ActiveIndex = XamDataGrid1.ActiveRecord.Index
         Me.SearchData()
         Try
             XamDataGrid1.SelectedItems.Records.Clear()
             ' Restores by position, not by dive, so the same index may point to another dive after
             ' a reload. An index of −1 or one past the new end throws, and the Catch leaves no
             ' active record.
-            XamDataGrid1.ActiveRecord = XamDataGrid1.Records([rem])
+            XamDataGrid1.ActiveRecord = XamDataGrid1.Records(ActiveIndex)
             ' Reselecting only when a media view is open reloads that view. In the list view the
             ' row just becomes active.
             If CurrentDisplay <> DisplayMode.MainList Then XamDataGrid1.ActiveRecord.IsSelected = True
