@@ -77,7 +77,6 @@ Module Main
     'Div-Tauchnr: 1111-22-3,33
 
     Public Function ToKomma(ByVal Numwert) As Double
-        Dim NoT1 As Double
         Dim NStr As String
 
 
@@ -89,8 +88,7 @@ Module Main
 
         'Kommazahlen wie z.B 0,75 auch akzeptieren als Eingabe.
         If IsNumeric(NStr) Then
-            NoT1 = CDbl(NStr)
-            Return NoT1
+            Return CDbl(NStr)
         End If
 
         Return 0

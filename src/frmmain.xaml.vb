@@ -402,9 +402,8 @@ Partial Public Class frmMain
             ' Argument layout: 0 is the program, 1 the view mode, 2 the dive, 3 the photo ID and 4
             ' a logbook path. The path is used only when five arguments exist and the file exists.
             If UBound(CmdLine) > 3 Then
-                Dim test As String = CmdLine(4)
-                If IO.File.Exists(test) = True Then
-                    LogFile = test
+                If IO.File.Exists(CmdLine(4)) = True Then
+                    LogFile = CmdLine(4)
                 Else
                     LogFile = Registry.GetValue("HKEY_CURRENT_USER\Software\Divinglog\Divinglog50\Start", "LogFile", "").ToString
                 End If
